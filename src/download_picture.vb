@@ -59,7 +59,7 @@ Public Class download_picture
             iCar = iCoderCar(iXOR, True)
 
             ' insérer le nouveau caractère à la place du caractère à l'endroit désigné (i)
-            Mid$(sCrypterXOR, i, 1) = Chr$(iCar)
+            Mid$(sCrypterXOR, i, 1) = Chr(iCar)
         Next
     End Function
     Public Function iXORCar(ByRef iCar As Integer, ByRef iNombre As Integer) As Integer
@@ -197,7 +197,7 @@ Public Class download_picture
         End Set
     End Property
 
-    Dim ConnexionSql = "Database =update;Data Source = update.example; User Id=reader; Password=<password>;Connection Timeout=40"
+    Dim ConnexionSql = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\RestoConcept\Database", "ConnexionSql", Nothing), "Database =update;Data Source = update.example; User Id=reader; Password=<password>;Connection Timeout=40")
     Private Sub download_picture_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         MyName = MyName
@@ -803,9 +803,13 @@ Public Class download_picture
         'de download vers path
         MyPath += test.text
 
-        Dim MyUrl = ListBox1.Items.Item(ListViewExtended1.SelectedItems(0).Index)
+        Dim MyUrl = test.Tag.Url
         ListViewExtended1.StartDownload(MyUrl, MyPath)
 
+    End Sub
+
+    Private Sub ListViewExtended1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListViewExtended1.SelectedIndexChanged
+        btnRemove.Enabled = ListViewExtended1.SelectedItems.Count > 0
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
