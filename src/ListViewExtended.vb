@@ -55,7 +55,7 @@ Public Class ListViewExtended
         Ligne.Tag = FileDownloader
         If Ancien IsNot Nothing AndAlso Ancien.IsBusy Then
             Ancien.CancelAsync()
-            AddHandler Ancien.RunWorkerCompleted, Sub() FileDownloader.RunWorkerAsync(Reprise)
+            AddHandler Ancien.RunWorkerCompleted, Sub() If Ligne.Tag Is FileDownloader Then FileDownloader.RunWorkerAsync(Reprise)
         Else
             FileDownloader.RunWorkerAsync(Reprise)
         End If

@@ -72,7 +72,7 @@ Public Class CloudTests
         Using Web As New WebFolder("RestoConcept.exe"), Program As New RunningProgram("update.exe")
             Program.Registry("ConnexionSql") = RunningProgram.Cloud & ";Port=1"
             Program.Start()
-            Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window("UPDATE") <> ""))
+            Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window(" FROM ") <> ""))
             Threading.Thread.Sleep(5000)
             Assert.True(Program.Running)
             Assert.Empty(Web.Requests)
