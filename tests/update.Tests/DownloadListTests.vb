@@ -34,6 +34,13 @@ Public Class DownloadListTests
         Assert.Equal("100 %", Row.SubItems(1).Text)
         Assert.Equal(Web.Files("big.bin"), File.ReadAllBytes(Path.Combine(Folder, "big.bin")))
         Assert.Contains("big.bin bytes=" & Kept & "-", Web.Requests)
+
+        ' the file is whole: the server answers 416 and the file stays
+        Form.btnResumeAll.PerformClick()
+        Assert.True(RunningProgram.WaitFor(Function() Not CType(Row.Tag, DownloadFileAsyncExtended).IsBusy))
+        Assert.Contains("big.bin bytes=" & Web.Files("big.bin").Length & "-", Web.Requests)
+        Assert.StartsWith("Completed", Row.SubItems(2).Text)
+        Assert.Equal(Web.Files("big.bin"), File.ReadAllBytes(Path.Combine(Folder, "big.bin")))
     End Sub
 
     <Fact>
