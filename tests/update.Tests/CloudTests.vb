@@ -11,8 +11,7 @@ Public Class CloudTests
 
     Private Shared Sub AssertArrive(ByVal Program As RunningProgram, ByVal Web As WebFolder, ParamArray Names() As String)
         For Each Name In Names
-            Dim Target = Path.Combine(Program.Folder, Name)
-            Assert.True(RunningProgram.WaitFor(Function() File.Exists(Target) AndAlso File.ReadAllBytes(Target).SequenceEqual(Web.Files(Name))), Name)
+            Assert.True(RunningProgram.WaitFor(Function() Program.Holds(Name, Web.Files(Name))), Name)
         Next
         Threading.Thread.Sleep(1000)
         Assert.Equal(Names.OrderBy(Function(n) n, StringComparer.Ordinal), Web.Requested())
@@ -62,8 +61,7 @@ Public Class CloudTests
             ' the rows are sorted: FR.ini is the first, though read second
             Web.Files("FR.ini") = Text.Encoding.UTF8.GetBytes("new FR.ini")
             RunningProgram.Click("SETUP RESTOCONCEPT", 60, 59, 2)
-            Dim Target = Path.Combine(Program.Folder, "FR.ini")
-            Assert.True(RunningProgram.WaitFor(Function() File.ReadAllText(Target) = "new FR.ini"))
+            Assert.True(RunningProgram.WaitFor(Function() Program.Holds("FR.ini", Web.Files("FR.ini"))))
         End Using
     End Sub
 

@@ -26,18 +26,28 @@ Public Class RunningProgram
 
     Public Property Registry(ByVal Name As String, Optional ByVal Key As String = Database) As String
         Get
-            Dim Values = Path.Combine(Folder, ".mono/registry/CurrentUser", Key, "values.xml")
+            Dim Values = RegistryFile(Key)
             If Not File.Exists(Values) Then Return Nothing
             Return XDocument.Load(Values).Root.Elements("value").Where(Function(v) v.@name = Name).Select(Function(v) v.Value).FirstOrDefault()
         End Get
         Set(ByVal Value As String)
-            Dim Values = Path.Combine(Folder, ".mono/registry/CurrentUser", Key, "values.xml")
+            Dim Values = RegistryFile(Key)
             Directory.CreateDirectory(Path.GetDirectoryName(Values))
             Dim Doc = If(File.Exists(Values), XDocument.Load(Values), New XDocument(<values/>))
             Doc.Root.Add(<value name=<%= Name %> type="string"><%= Value %></value>)
             Doc.Save(Values)
         End Set
     End Property
+
+    Private Function RegistryFile(ByVal Key As String) As String
+        Return Path.Combine(Folder, ".mono/registry/CurrentUser", Key, "values.xml")
+    End Function
+
+    ''' <summary>Whether the file Name, under the program's folder, holds Data.</summary>
+    Public Function Holds(ByVal Name As String, ByVal Data As Byte()) As Boolean
+        Dim Target = Path.Combine(Folder, Name)
+        Return File.Exists(Target) AndAlso File.ReadAllBytes(Target).SequenceEqual(Data)
+    End Function
 
     Public Sub Start()
         Dim Info As New ProcessStartInfo("mono", Path.Combine(Folder, ExeName)) With {.WorkingDirectory = Folder, .UseShellExecute = False}
@@ -112,7 +122,7 @@ Public Class WebFolder
         Return "http://localhost/pic/" & Name
     End Function
 
-    ''' <summary>The names requested, each once, in order.</summary>
+    ''' <summary>The names requested, each once, sorted.</summary>
     Public Function Requested() As String()
         Return Requests.Select(Function(r) r.Split(" "c)(0)).Distinct().OrderBy(Function(n) n, StringComparer.Ordinal).ToArray()
     End Function

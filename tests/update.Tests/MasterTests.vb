@@ -19,8 +19,7 @@ Public Class MasterTests
                      "ListModePaid.ini", "RestoConcept_Tablette.exe", "RestoConcept.exe", "tpe.exe", "updatepic.exe"}
         Using Web As New WebFolder(Names), Program = Master("update.exe", "1", "")
             For Each Name In Names
-                Dim Target = Path.Combine(Program.Folder, Name)
-                Assert.True(RunningProgram.WaitFor(Function() File.Exists(Target) AndAlso File.ReadAllBytes(Target).SequenceEqual(Web.Files(Name))), Name)
+                Assert.True(RunningProgram.WaitFor(Function() Program.Holds(Name, Web.Files(Name))), Name)
             Next
             Assert.NotEqual("", RunningProgram.Window("UPDATE FROM RESTOCONCEPT MASTER"))
         End Using
@@ -33,8 +32,7 @@ Public Class MasterTests
         Using Web As New WebFolder(Pictures.Concat(Messages).Concat({"Other.jpeg", "other.txt"}).ToArray()),
               Program = Master("updatepic.exe", "0", "ncrpjp") ' "master" as sCrypterXOR writes it
             For Each Name In Pictures.Select(Function(n) "TreeView/" & n).Concat(Messages.Select(Function(n) "MSG/" & n))
-                Dim Target = Path.Combine(Program.Folder, Name)
-                Assert.True(RunningProgram.WaitFor(Function() File.Exists(Target) AndAlso File.ReadAllBytes(Target).SequenceEqual(Web.Files(Path.GetFileName(Name)))), Name)
+                Assert.True(RunningProgram.WaitFor(Function() Program.Holds(Name, Web.Files(Path.GetFileName(Name)))), Name)
             Next
             Threading.Thread.Sleep(1000)
             Assert.Equal(Pictures.Concat(Messages).OrderBy(Function(n) n, StringComparer.Ordinal), Web.Requests.Select(Function(r) r.Trim()).OrderBy(Function(n) n, StringComparer.Ordinal))
