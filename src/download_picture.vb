@@ -299,28 +299,29 @@ Public Class download_picture
                     End If
                 End If
 
-                Dim Connexion As New MySqlConnection(ConnexionSql)
-                Dim cmd As New MySqlCommand(requete, Connexion)
-                Dim Chemin As String = Application.StartupPath & "\"
-                Connexion.Open()
-                ListBox1.Items.Clear()
-                Dim reader As MySqlDataReader = cmd.ExecuteReader
-                While reader.Read
+                Using Connexion As New MySqlConnection(ConnexionSql)
+                    Dim cmd As New MySqlCommand(requete, Connexion)
+                    Dim Chemin As String = Application.StartupPath & "\"
+                    Connexion.Open()
+                    ListBox1.Items.Clear()
+                    Dim reader As MySqlDataReader = cmd.ExecuteReader
+                    While reader.Read
 
-                    Dim MyUrl As String = reader.GetString(2)
-                    ListBox1.Items.Add(MyUrl)
-                    If Not Etat Then
-                        ListViewExtended1.ResumeDownload(MyUrl, IO.Path.Combine(Chemin, reader.GetString(0)))
+                        Dim MyUrl As String = reader.GetString(2)
+                        ListBox1.Items.Add(MyUrl)
+                        If Not Etat Then
+                            ListViewExtended1.ResumeDownload(MyUrl, IO.Path.Combine(Chemin, reader.GetString(0)))
 
-                    Else
-                        ListViewExtended1.StartDownload(MyUrl, IO.Path.Combine(Chemin, reader.GetString(0)))
+                        Else
+                            ListViewExtended1.StartDownload(MyUrl, IO.Path.Combine(Chemin, reader.GetString(0)))
 
 
-                    End If
-                End While
-                cmd.Dispose()
-                reader.Close()
-                Connexion.Close()
+                        End If
+                    End While
+                    cmd.Dispose()
+                    reader.Close()
+                    Connexion.Close()
+                End Using
             Else
                 Dim Name = System.IO.Path.GetFileName(Application.ExecutablePath).ToLower
 
@@ -532,7 +533,7 @@ Public Class download_picture
                 End If
             End If
         Catch ex As Exception
-            Console.WriteLine(ex.Message)
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
     Private Sub DownlaodPIC(ByRef Etat As String)
@@ -813,8 +814,8 @@ Public Class download_picture
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        Lecture(False)
         Timer1.Enabled = False
+        Lecture(False)
 
     End Sub
 

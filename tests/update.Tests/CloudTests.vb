@@ -66,12 +66,12 @@ Public Class CloudTests
     End Sub
 
     <Fact>
-    Public Sub AnUnreachableDatabaseLeavesTheListEmptyAndTheProgramRunning()
+    Public Sub AnUnreachableDatabaseShowsItsErrorAndLeavesTheProgramRunning()
         Using Web As New WebFolder("RestoConcept.exe"), Program As New RunningProgram("update.exe")
             Program.Registry("ConnexionSql") = RunningProgram.Cloud & ";Port=1"
             Program.Start()
             Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window(" FROM ") <> ""))
-            Threading.Thread.Sleep(5000)
+            Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window("^update$") <> ""))
             Assert.True(Program.Running)
             Assert.Empty(Web.Requests)
         End Using

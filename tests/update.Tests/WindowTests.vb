@@ -25,6 +25,10 @@ Public Class WindowTests
             File.WriteAllText(Path.Combine(Program.Folder, "RestoConcept.exe"), "master")
             Program.Start()
             Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window(" FROM ") <> ""))
+            If Tablette = "0" Then ' the unreachable cloud's message box comes first
+                Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window("^update$") <> ""))
+                RunningProgram.Tool("xdotool", "search --name ""^update$"" windowactivate --sync key Return")
+            End If
             RunningProgram.Tool("wmctrl", "-c UPDATE")
             Assert.True(RunningProgram.WaitFor(Function() Not Program.Running))
             Dim Published = Path.Combine(Program.Folder, "C:/wamp/www/pic")
