@@ -71,9 +71,7 @@ Public Class CloudTests
             Program.Registry("ConnexionSql") = RunningProgram.Cloud & ";Port=1"
             Program.Start()
             Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window(" FROM ") <> ""))
-            Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window("^update$") <> ""))
-            Assert.True(Program.Running)
-            Assert.Empty(Web.Requests)
+            Program.AssertShowsAnErrorAndFetchesNothing(Web)
         End Using
     End Sub
 End Class

@@ -49,6 +49,13 @@ Public Class RunningProgram
         Return File.Exists(Target) AndAlso File.ReadAllBytes(Target).SequenceEqual(Data)
     End Function
 
+    ''' <summary>The program shows its error in a message box (titled "update"), goes on running and fetches nothing.</summary>
+    Public Sub AssertShowsAnErrorAndFetchesNothing(ByVal Web As WebFolder)
+        Assert.True(WaitFor(Function() Window("^update$") <> ""))
+        Assert.True(Running)
+        Assert.Empty(Web.Requests)
+    End Sub
+
     Public Sub Start()
         Dim Info As New ProcessStartInfo("mono", Path.Combine(Folder, ExeName)) With {.WorkingDirectory = Folder, .UseShellExecute = False}
         Info.EnvironmentVariables("HOME") = Folder

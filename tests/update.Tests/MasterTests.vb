@@ -42,9 +42,7 @@ Public Class MasterTests
     <Fact>
     Public Sub AWrongPasswordEndsInAMessageBox()
         Using Web As New WebFolder(), Program = Master("updatepic.exe", "0", "wrong")
-            Assert.True(RunningProgram.WaitFor(Function() RunningProgram.Window("^update$") <> ""))
-            Assert.True(Program.Running)
-            Assert.Empty(Web.Requests)
+            Program.AssertShowsAnErrorAndFetchesNothing(Web)
         End Using
     End Sub
 End Class
