@@ -1,4 +1,5 @@
-''' <summary>Jobs J2, J3 and J4 against the cloud database of stubs/cloud.sql, and J9 on their rows.</summary>
+''' <summary>The cloud update, the cloud setup and Start Download against the cloud database of stubs/cloud.sql, and the
+''' double-click on their rows.</summary>
 Public Class CloudTests
     Private Shared Function Cloud(ByVal ExeName As String, Optional ByVal MyName As String = "RestoConcept", Optional ByVal Fdm As String = "0") As RunningProgram
         Dim Program As New RunningProgram(ExeName)

@@ -1,4 +1,4 @@
-''' <summary>Jobs J7 and J8: the download list, and the form's buttons that act on its rows (the form is not shown, so
+''' <summary>The download list, and the form's buttons that act on its rows (the form is not shown, so
 ''' nothing reads the cloud).</summary>
 Public Class DownloadListTests
     Implements IDisposable

@@ -1,4 +1,4 @@
-''' <summary>Jobs J5 and J6: the tablet's and the pictures' update from the master's web folder (and, for pictures,
+''' <summary>The tablet's and the pictures' update from the master's web folder (and, for pictures,
 ''' its database of stubs/master.sql).</summary>
 Public Class MasterTests
     Private Shared Function Master(ByVal ExeName As String, ByVal Tablette As String, ByVal Password As String) As RunningProgram

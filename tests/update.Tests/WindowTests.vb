@@ -1,4 +1,4 @@
-''' <summary>Jobs J10 and J11: the product switch and the publish on closing.</summary>
+''' <summary>The product switch and the publish on closing.</summary>
 Public Class WindowTests
     <Fact>
     Public Sub RetailConceptStoresMyNameAndRestartsOnItsTable()
