@@ -673,7 +673,7 @@ Public Class download_picture
     End Sub
 
 
-    Private Sub btnResume_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartDownload.Click
+    Private Sub btnStartDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartDownload.Click
         For t As Integer = ListViewExtended1.Items.Count - 1 To 0 Step -1
 
             ListViewExtended1.Items(t).Remove()
