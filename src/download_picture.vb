@@ -246,7 +246,7 @@ Public Class download_picture
                         Else
                             Select Case System.IO.Path.GetFileName(Application.ExecutablePath).ToLower
                                 Case "updatepic.exe"
-                                    DownlaodPIC(Etat)
+                                    DownloadPIC(Etat)
                                     Return
                                 Case "update.exe"
                                     Me.Text = "UPDATE RESTOCONCEPT FROM CLOUD"
@@ -266,7 +266,7 @@ Public Class download_picture
                         Else
                             Select Case System.IO.Path.GetFileName(Application.ExecutablePath).ToLower
                                 Case "updatepic.exe"
-                                    DownlaodPIC(Etat)
+                                    DownloadPIC(Etat)
                                     Return
                                 Case "update.exe"
                                     Me.Text = "UPDATE RETAILCONCEPT FROM CLOUD"
@@ -286,7 +286,7 @@ Public Class download_picture
                     Else
                         Select Case System.IO.Path.GetFileName(Application.ExecutablePath).ToLower
                             Case "updatepic.exe"
-                                DownlaodPIC(Etat)
+                                DownloadPIC(Etat)
                                 Return
                             Case "update.exe"
                                 Me.Text = "UPDATE FDM RESTOCONCEPT FROM CLOUD"
@@ -329,7 +329,7 @@ Public Class download_picture
                 Dim MyUrl As String = ""
 
                 If Name = "updatepic.exe" Then
-                    DownlaodPIC(Etat)
+                    DownloadPIC(Etat)
                     Return
                 Else
                     Me.Text = "UPDATE FROM RESTOCONCEPT MASTER "
@@ -536,7 +536,7 @@ Public Class download_picture
             MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
-    Private Sub DownlaodPIC(ByRef Etat As String)
+    Private Sub DownloadPIC(ByRef Etat As String)
         Try
 
             Dim updatelocation As String = IO.Path.GetFileName(Application.ExecutablePath).ToLower

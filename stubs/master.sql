@@ -1,5 +1,5 @@
 -- Stand-in of the master PC's MySQL database of the point-of-sale program: only the tables and columns that
--- DownlaodPIC reads, a user, and rows covering the forms of `nom` that it splits (on |, \ and :).
+-- DownloadPIC reads, a user, and rows covering the forms of `nom` that it splits (on |, \ and :).
 CREATE DATABASE IF NOT EXISTS master;
 USE master;
 DROP TABLE IF EXISTS treeview, stock;
