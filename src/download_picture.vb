@@ -536,7 +536,7 @@ Public Class download_picture
             MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
-    Private Sub DownloadPIC(ByRef Etat As String)
+    Private Sub DownloadPIC(ByVal Etat As Boolean)
         Try
 
             Dim updatelocation As String = IO.Path.GetFileName(Application.ExecutablePath).ToLower
@@ -573,7 +573,7 @@ Public Class download_picture
 
                     If Not ListBox1.Items.Contains(MyUrl) Then
                         ListBox1.Items.Add(MyUrl)
-                        If Not CBool(Etat) Then
+                        If Not Etat Then
                             ListViewExtended1.ResumeDownload(MyUrl, IO.Path.Combine(updatelocation, Name))
                         Else
                             ListViewExtended1.StartDownload(MyUrl, IO.Path.Combine(updatelocation, Name))
@@ -588,7 +588,7 @@ Public Class download_picture
                         MyUrl = "http://" & SQLDataSource & "/pic/" & Name
                         If Not ListBox1.Items.Contains(MyUrl) Then
                             ListBox1.Items.Add(MyUrl)
-                            If Not CBool(Etat) Then
+                            If Not Etat Then
                                 ListViewExtended1.ResumeDownload(MyUrl, IO.Path.Combine(updatelocation, Name))
 
                             Else
@@ -624,7 +624,7 @@ Public Class download_picture
                         MyUrl = "http://" & SQLDataSource & "/pic/" & Name
                         If Not ListBox1.Items.Contains(MyUrl) Then
                             ListBox1.Items.Add(MyUrl)
-                            If Not CBool(Etat) Then
+                            If Not Etat Then
                                 ListViewExtended1.ResumeDownload(MyUrl, IO.Path.Combine(updatelocation, Name))
                             Else
                                 ListViewExtended1.StartDownload(MyUrl, IO.Path.Combine(updatelocation, Name))
