@@ -800,11 +800,11 @@ Public Class download_picture
 
 
         Dim MyPath As String = Application.StartupPath & "\"
-        Dim test As Object = ListViewExtended1.SelectedItems(0)
+        Dim Ligne As Object = ListViewExtended1.SelectedItems(0)
         'de download vers path
-        MyPath += test.text
+        MyPath += Ligne.text
 
-        Dim MyUrl = test.Tag.Url
+        Dim MyUrl = Ligne.Tag.Url
         ListViewExtended1.StartDownload(MyUrl, MyPath)
 
     End Sub
