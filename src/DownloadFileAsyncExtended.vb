@@ -30,7 +30,7 @@ Public Class DownloadFileAsyncExtended
         Dim Reponse As HttpWebResponse
         Try
             Reponse = Requete.GetResponse()
-        Catch ex As WebException When ex.Response IsNot Nothing AndAlso CType(ex.Response, HttpWebResponse).StatusCode = 416
+        Catch ex As WebException When ex.Response IsNot Nothing AndAlso CType(ex.Response, HttpWebResponse).StatusCode = HttpStatusCode.RequestedRangeNotSatisfiable
             ' the file is already whole
             e.Result = Recu & " / " & Recu
             Return
